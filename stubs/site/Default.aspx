@@ -1,0 +1,7 @@
+<%@ Page Inherits="DotNetNuke.Framework.DefaultPage" %>
+<%-- Stand-in for DotNetNuke's page: one page that holds this module. --%>
+<!DOCTYPE html>
+<html>
+<head><title>Page Counter</title></head>
+<body><form runat="server"></form></body>
+</html>
