@@ -109,9 +109,12 @@ Public Class viewAdmin
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         Dim objModules As New DotNetNuke.Entities.Modules.ModuleController
         With objModules
-            ' The text is stored as entered. The view reads it back with CType to Integer, so it
-            ' must be whole-number text.
-            .UpdateModuleSetting(Me.ModuleId, "CurrentCount", tbPageCount.Text)
+            ' The view reads the count back with CType to Integer, so only whole-number text is
+            ' stored; any other text leaves the stored count as it was.
+            Dim iCount As Integer
+            If Integer.TryParse(tbPageCount.Text, iCount) Then
+                .UpdateModuleSetting(Me.ModuleId, "CurrentCount", iCount.ToString)
+            End If
             .UpdateModuleSetting(Me.ModuleId, "CountAdmin", rblCountAdmin.SelectedItem.Value)
             ' A value in brackets is treated as a CSS class name, and any other value as inline
             ' CSS.

@@ -87,6 +87,9 @@ Public Class PageCounterTests
         editor.Submit(editor.Get(AdminUrl(106)), AdminUrl(106), "btnSave", "tbPageCount", "41", "tbPageCountStyle", "[big]", "tbPageCountFormat", "000", "tbHeader", "Top", "tbFooter", "Bottom")
         Dim page = Visitor().Get("/Default.aspx?mid=106")
         Assert.Matches("_lblHeaderText"">Top</span>.*\s.*_lblPageCounter"" class=""big"">042</span>.*\s.*_lblFooterText"">Bottom</span>", page)
+        ' A count that is not a whole number is not stored: the count goes on from 42.
+        editor.Submit(editor.Get(AdminUrl(106)), AdminUrl(106), "btnSave", "tbPageCount", "")
+        Assert.Equal("043", Count(Visitor().Get("/Default.aspx?mid=106")))
     End Sub
 
     <Fact>
